@@ -6,12 +6,14 @@ Module SignConversionExtensions16
     ''' Reinterprets the same 16 bits with no overflow check: &amp;HFFFF gives -1, and
     ''' ToUnsigned(-1) gives &amp;HFFFF.
     ''' </summary>
+    <Extension()>
     Public Function ToSigned(ByVal n As UInt16) As Int16
         Dim conv As New Union
         conv.UInt16 = n
         Return conv.Int16
     End Function
 
+    <Extension()>
     Public Function ToUnsigned(ByVal n As Int16) As UInt16
         Dim conv As New Union
         conv.Int16 = n

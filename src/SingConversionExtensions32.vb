@@ -6,12 +6,14 @@ Module SingConversionExtensions32
     ''' Reinterprets the same 32 bits with no overflow check: &amp;HFFFFFFFF gives -1, and
     ''' ToUnsigned(-1) gives &amp;HFFFFFFFF.
     ''' </summary>
+    <Extension()>
     Public Function ToSigned(ByVal n As UInt32) As Int32
         Dim conv As New Union
         conv.UInt32 = n
         Return conv.Int32
     End Function
 
+    <Extension()>
     Public Function ToUnsigned(ByVal n As Int32) As UInt32
         Dim conv As New Union
         conv.Int32 = n
