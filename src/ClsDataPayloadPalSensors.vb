@@ -50,7 +50,7 @@ Public Class ClsDataPayloadPalSensors
     ''' <summary>
     ''' Layout: a count byte, then for each element a 4-byte header (format, sensor code, extra
     ''' byte, data length) followed by that many data bytes. In the format byte, bit 7 marks an
-    ''' error with its code in bits 0..6, bit 4 marks the extra byte valid, and bits 0..1 select the
+    ''' error with its code in bits 0..6, bit 4 marks the extra byte valid, and bits 0..2 select the
     ''' data type.
     ''' </summary>
     Public Function parseByteArray(ByRef b() As Byte) As Boolean Implements ITweDataPayload.parseByteArray
@@ -86,7 +86,7 @@ Public Class ClsDataPayloadPalSensors
                 Else
                     elem.IsError = False
                     Dim datalen As Byte
-                    Select Case fmt And &H3
+                    Select Case fmt And &H7
                         Case ClsDataPalSenseElement.E_DATA_TYPE.Byte_U
                             ' A data length of 0 makes CByte(-1) throw, and the whole parse
                             ' returns False.
@@ -99,7 +99,7 @@ Public Class ClsDataPayloadPalSensors
                             datalen = CByte(dlen - 1)
                             elem.Data = New SByte(datalen) {}
                             For j As Integer = 0 To datalen
-                                elem.Data(j) = b(idx + j)
+                                elem.Data(j) = If(b(idx + j) < &H80, b(idx + j), b(idx + j) - &H100)
                             Next
                         Case ClsDataPalSenseElement.E_DATA_TYPE.Word_U
                             ' dlen counts bytes, so dlen 4 gives datalen 1, which is two words.
@@ -122,16 +122,16 @@ Public Class ClsDataPayloadPalSensors
                                 elem.Data(j) = get_BE_DWORD(b, idx + j * 4)
                             Next
                         Case ClsDataPalSenseElement.E_DATA_TYPE.DWord_S
-                            datalen = CByte(dlen / 4)
+                            datalen = CByte(dlen / 4 - 1)
                             elem.Data = New Int32(datalen) {}
                             For j As Integer = 0 To datalen
-                                Dim tmp As UInt16 = get_BE_DWORD(b, CInt(idx + j * 4))
+                                Dim tmp As UInt32 = get_BE_DWORD(b, CInt(idx + j * 4))
                                 elem.Data(j) = tmp.ToSigned
                             Next
 
                         Case ClsDataPalSenseElement.E_DATA_TYPE.Hex
                             datalen = CByte(dlen - 1)
-                            elem.Data = New Byte(dlen) {}
+                            elem.Data = New Byte(datalen) {}
                             For j As Integer = 0 To datalen
                                 elem.Data(j) = b(idx + j)
                             Next
