@@ -51,9 +51,8 @@ Module MDataGenerator
 
         Dim objRet As ITweDataFormat = Nothing
 
-        ' A first byte of &HF0 or above gives Nothing. An empty array throws here, outside the
-        ' Try.
-        If CInt(b(0)) < &HF0 Then
+        ' An empty array or a first byte of &HF0 or above gives Nothing.
+        If b.Length > 0 AndAlso CInt(b(0)) < &HF0 Then
             Try
 
                 '標準アプリケーションのフォーマット

@@ -48,6 +48,8 @@ Public Class ClsDataFormatPalAppTests
         ' Flag byte 0: the &H81 payload rejects it.
         Assert.Null(ReadFrame(":78811500A881012345001234000BB81A050F102030FFC901").objFormat)
         Assert.Null(ReadFrame(":F0811501A881012345001234000BB81A050F102030FFC988").objFormat)
+        ' Only the LRC: the payload is empty.
+        Assert.Null(ReadFrame(":00").objFormat)
     End Sub
 
 End Class
