@@ -176,7 +176,8 @@ Public Class ClsDataPresentationAscii
 
     End Property
     Public Overrides Function ToString() As String
-        Dim b() As Byte = toByteArray()
+        ' Without a frame to write, only the time is given.
+        Dim b() As Byte = If(toByteArray(), New Byte() {})
         Return System.Text.Encoding.ASCII.GetString(b) + " (" + _timeGot.ToString + ")"
     End Function
 

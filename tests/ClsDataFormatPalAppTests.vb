@@ -41,6 +41,7 @@ Public Class ClsDataFormatPalAppTests
         Assert.Equal(CByte(2), p.objFormat.byFormatType)
         Assert.IsType(Of ClsDataPayloadPalSensors)(p.objFormat.objPayload)
         Assert.Null(p.toByteArray())
+        Assert.Equal(" (" & p.timeGot.ToString & ")", p.ToString())
     End Sub
 
     <Fact>
