@@ -129,9 +129,9 @@ Module MDataGenerator
     ''' WORD を short に変換する。
     ''' </summary>
     Public Function conv_WORT_TO_SHORT(ByVal Number As UInt16) As Object
-        ' Values above &H8000 map to negative, so &HFFFF gives -1. The boxed result is Integer
+        ' Values from &H8000 up map to negative, so &HFFFF gives -1. The boxed result is Integer
         ' when negative and UInt16 otherwise.
-        If Number > &H8000 Then
+        If Number >= &H8000 Then
             Return ((&H10000 - Number) * -1)
         Else
             Return Number
@@ -144,7 +144,7 @@ Module MDataGenerator
     Public Function conv_DWORT_TO_Integer(ByVal Number As UInt32) As Object
         ' &HFFFFFFFE gives -2 as a Long. Otherwise the UInt32 itself is returned, so the boxed
         ' type differs.
-        If Number > &H80000000UI Then
+        If Number >= &H80000000UI Then
             Return ((&H100000000 - Number) * -1)
         Else
             Return Number
