@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Module SingConversionExtensions32
+Module SignConversionExtensions32
 
     ''' <summary>
     ''' Reinterprets the same 32 bits with no overflow check: &amp;HFFFFFFFF gives -1, and
