@@ -128,7 +128,7 @@ Module MDataGenerator
     ''' <summary>
     ''' WORD を short に変換する。
     ''' </summary>
-    Public Function conv_WORT_TO_SHORT(ByVal Number As UInt16) As Object
+    Public Function conv_WORD_TO_SHORT(ByVal Number As UInt16) As Object
         ' Values from &H8000 up map to negative, so &HFFFF gives -1. The boxed result is Integer
         ' when negative and UInt16 otherwise.
         If Number >= &H8000 Then
@@ -141,7 +141,7 @@ Module MDataGenerator
     ''' <summary>
     ''' DWORD を Integer に変換する。
     ''' </summary>
-    Public Function conv_DWORT_TO_Integer(ByVal Number As UInt32) As Object
+    Public Function conv_DWORD_TO_Integer(ByVal Number As UInt32) As Object
         ' &HFFFFFFFE gives -2 as a Long. Otherwise the UInt32 itself is returned, so the boxed
         ' type differs.
         If Number >= &H80000000UI Then
