@@ -35,10 +35,10 @@ Public Class ClsDataPayloadStdApp_0x81
         b(2) = _byLQI
         set_BE_DWORD(_iAddrSender, b, 3)
         b(7) = _byAddrDst
-        set_BE_Word(_iTimeStamp, b, 8)
+        set_BE_WORD(_iTimeStamp, b, 8)
         b(10) = _byRelayFlg
 
-        set_BE_Word(iVolt, b, 11)
+        set_BE_WORD(iVolt, b, 11)
         b(13) = _byTemp
 
         ' Each mask must fit in one byte here.
@@ -83,10 +83,10 @@ Public Class ClsDataPayloadStdApp_0x81
                 _byLQI = b(2)
                 _iAddrSender = get_BE_DWORD(b, 3)
                 _byAddrDst = b(7)
-                _iTimeStamp = get_BE_Word(b, 8)
+                _iTimeStamp = get_BE_WORD(b, 8)
                 _byRelayFlg = b(10)
 
-                _iVolt = get_BE_Word(b, 11)
+                _iVolt = get_BE_WORD(b, 11)
                 _byTemp = b(13)
 
                 _iBtnMask = b(14)
