@@ -42,9 +42,7 @@ Public Class ClsDataPayloadPalSensors
 
     Public Function toByteArray() As Byte() Implements ITweDataPayload.toByteArray
 
-        Dim b() As Byte = Nothing
-
-        Return b
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -70,7 +68,6 @@ Public Class ClsDataPayloadPalSensors
 
                 ' Without bit 4, Ex stays Nothing and the third header byte is skipped.
                 If (fmt And &H10) Then
-                    elem.Ex = CType(0, Byte)
                     elem.Ex = b(idx + 2)
                 End If
 
@@ -125,7 +122,7 @@ Public Class ClsDataPayloadPalSensors
                             datalen = CByte(dlen / 4 - 1)
                             elem.Data = New Int32(datalen) {}
                             For j As Integer = 0 To datalen
-                                Dim tmp As UInt32 = get_BE_DWORD(b, CInt(idx + j * 4))
+                                Dim tmp As UInt32 = get_BE_DWORD(b, idx + j * 4)
                                 elem.Data(j) = tmp.ToSigned
                             Next
 

@@ -36,11 +36,9 @@ Module MDataGenerator
     ''' PAL 測定データのペイロードエレメントを生成する。1 個生成する。
     ''' </summary>
     Public Function genDataPayloadPAL(ByRef b() As Byte) As ITweDataPayload
-        Dim objRet As ITweDataPayload = Nothing
         ' There is no Try here, so a constructor exception reaches the caller instead of giving
         ' Nothing.
-        objRet = New ClsDataPayloadPalSensors(b)
-        Return objRet
+        Return New ClsDataPayloadPalSensors(b)
     End Function
 
 
@@ -52,7 +50,7 @@ Module MDataGenerator
         Dim objRet As ITweDataFormat = Nothing
 
         ' An empty array or a first byte of &HF0 or above gives Nothing.
-        If b.Length > 0 AndAlso CInt(b(0)) < &HF0 Then
+        If b.Length > 0 AndAlso b(0) < &HF0 Then
             Try
 
                 '標準アプリケーションのフォーマット
@@ -102,11 +100,7 @@ Module MDataGenerator
         Dim num_mid2 As UInt32 = dw1 << (8 * 1)
         Dim num_low As UInt32 = dw0
 
-        Dim ui As UInt32
-
-        ui = num_high + num_mid1 + num_mid2 + num_low
-
-        Return ui
+        Return num_high + num_mid1 + num_mid2 + num_low
     End Function
 
     Public Function get_BE_WORD(ByRef b() As Byte, ByVal idx As Integer) As UInt16
@@ -118,11 +112,7 @@ Module MDataGenerator
         Dim num_high As UInt32 = w1 << (8 * 1)
         Dim num_low As UInt16 = w0
 
-        Dim ui As UInt16
-
-        ui = num_high + num_low
-
-        Return ui
+        Return num_high + num_low
     End Function
 
     ''' <summary>
