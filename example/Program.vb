@@ -18,7 +18,7 @@ Module Program
         Dim payload() As Byte = New ClsDataPayloadStdApp_0x80(CUShort(args(0)), CUShort(args(1)), pwm).toByteArray()
         Dim b(payload.Length + 1) As Byte
         b(0) = &H78
-        b(1) = &H80
+        b(1) = ClsDataPayloadStdApp_0x80._BY_PKT_ID
         payload.CopyTo(b, 2)
         Dim p As New ClsDataPresentationAscii(New ClsDataFormatPalApp(b))
         Console.Write(System.Text.Encoding.ASCII.GetString(p.toByteArray()))

@@ -24,7 +24,7 @@ Public Class ClsDataFormatPalApp
 
     Public Function parseByteArray(ByRef b() As Byte) As Boolean Implements ITweDataFormat.parseByteArray
         Try
-            If b(1) = &H80 Or b(1) = &H81 Then
+            If b(1) = ClsDataPayloadStdApp_0x80._BY_PKT_ID Or b(1) = ClsDataPayloadStdApp_0x81._BY_PKT_ID Then
                 ReDim _abyHeader(1)
                 _byFormatType = twePayloadFmtTypeSimple
             Else

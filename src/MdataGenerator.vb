@@ -14,13 +14,13 @@ Module MDataGenerator
         ' because the exception is swallowed. Callers must check for Nothing.
         Dim objRet As ITweDataPayload = Nothing
         Select Case cmd
-            Case &H80
+            Case ClsDataPayloadStdApp_0x80._BY_PKT_ID
                 Try
                     objRet = New ClsDataPayloadStdApp_0x80(b)
                 Catch ex As Exception
 
                 End Try
-            Case &H81
+            Case ClsDataPayloadStdApp_0x81._BY_PKT_ID
                 Try
                     objRet = New ClsDataPayloadStdApp_0x81(b)
                 Catch ex As Exception
